@@ -1,0 +1,4 @@
+Public Class Debtor
+    Inherits Contact
+
+End Class
