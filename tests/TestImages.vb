@@ -2,6 +2,9 @@ Imports System.Drawing
 Imports System.Drawing.Imaging
 Imports System.IO
 
+' libgdiplus is not safe for drawing on several threads at once, so the tests run one at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Reads back what the generator drew: the QR payload and the colours of a bitmap.
 ''' </summary>
