@@ -155,10 +155,16 @@ Public Class QRBillGeneratorTests
 
         reference.Number = "210000000003139471430009017"
         Assert.Equal("21 00000 00003 13947 14300 09017", reference.Number)
+        reference.Number = reference.Number
+        Assert.Equal("21 00000 00003 13947 14300 09017", reference.Number)
 
+        ' A number set before its type is grouped again for the new type.
         reference.Type = Reference.ReferenceType.SCOR
+        Assert.Equal("2100 0000 0003 1394 7143 0009 017", reference.Number)
         reference.Number = "RF185 39007 547034"
         Assert.Equal("RF18 5390 0754 7034", reference.Number)
+        reference.Number = ""
+        Assert.Equal("", reference.Number)
 
         reference.Type = Reference.ReferenceType.NON
         reference.Number = "any  text"

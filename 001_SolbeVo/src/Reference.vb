@@ -9,9 +9,10 @@ Public Class Reference
         End Get
         Set(value As String)
             m_number = String.Empty
-            ' Formatting follows the current Type, so set Type before Number.
+            ' Formatting follows the current Type, and a later change of Type formats it again.
             Select Case Me.Type
                 Case ReferenceType.QRR
+                    value = value.Replace(" ", "")
                     Dim pos As Integer = value.Length
                     ' Groups of five from the right leave any short group first, e.g.
                     ' "123456789012" becomes "12 34567 89012".
@@ -27,7 +28,7 @@ Public Class Reference
                 Case ReferenceType.SCOR
                     ' Spaces are removed first, then grouped in fours from the left, e.g.
                     ' "RF18539007547034" becomes "RF18 5390 0754 7034".
-                    m_number = Regex.Replace(Replace(value, " ", ""), ".{4}", "$0 ").Trim
+                    m_number = Regex.Replace(value.Replace(" ", ""), ".{4}", "$0 ").Trim
                 Case ReferenceType.NON
                     m_number = value
             End Select
@@ -40,7 +41,7 @@ Public Class Reference
         End Get
         Set(value As ReferenceType)
             m_type = value
-            m_number = m_number
+            Me.Number = m_number
         End Set
     End Property
 
