@@ -55,7 +55,7 @@ Public Class QRBillGeneratorTests
     End Sub
 
     <Fact>
-    Public Sub SaveQRBill_WritesTheSlipIntoAMissingFolderAndSwallowsAnUnwritableName()
+    Public Sub SaveQRBill_WritesTheSlipIntoAMissingFolderAndReportsAnUnwritableName()
         Dim generator As New QRBillGenerator
         Dim fileName As String = Path.Combine(NewFolder(), "bills", "bill.png")
 
@@ -67,7 +67,7 @@ Public Class QRBillGeneratorTests
 
         ' The saved file stands where a folder is needed, so nothing can be written below it.
         Dim unwritable As String = Path.Combine(fileName, "bill.png")
-        generator.SaveQRBill(unwritable)
+        Assert.ThrowsAny(Of IOException)(Sub() generator.SaveQRBill(unwritable))
         Assert.False(File.Exists(unwritable))
     End Sub
 
@@ -147,6 +147,9 @@ Public Class QRBillGeneratorTests
         generator.SaveQRCode(fileName, "Any content")
 
         Assert.Equal("Any content", DecodeQRCode(fileName))
+
+        ' Content beyond a QR code's capacity is reported, not drawn as a blank code.
+        Assert.Throws(Of QRCoder.Exceptions.DataTooLongException)(Function() generator.GetQRCode(New String("x"c, 3000)))
     End Sub
 
     <Fact>

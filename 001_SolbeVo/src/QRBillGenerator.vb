@@ -1178,7 +1178,7 @@ Public Class QRBillGenerator
 
     ''' <summary>
     ''' Returns a 544 × 544 px bitmap at 300 dpi (≈ 46 mm square) with the Swiss cross in the
-    ''' centre. Errors are swallowed, so a partly drawn bitmap may come back.
+    ''' centre. Errors, such as content too long for a QR code, are passed on to the caller.
     ''' </summary>
     Public Function GetQRCode(ByVal qrCodeContent As String) As Bitmap
 
@@ -1235,6 +1235,7 @@ Public Class QRBillGenerator
                 qrBillGraphic.DrawString("Demo", fontSubHeaderText, New SolidBrush(Color.Red), New PointF(CSng(swissQRBillQRCodeBitmap.Width / 2), CSng(swissQRBillQRCodeBitmap.Height / 2)))
             End If
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -1408,8 +1409,8 @@ Public Class QRBillGenerator
     End Function
 
     ''' <summary>
-    ''' Creates the target folder first, then saves GetQRBill's result. Every failure is swallowed,
-    ''' and in that case no file is written.
+    ''' Creates the target folder first, then saves GetQRBill's result. Every failure is passed on
+    ''' to the caller, and in that case no file is written.
     ''' </summary>
     Public Sub SaveQRBill(ByVal fileName As String, Optional ByVal cropImage As Boolean = False)
 
@@ -1417,6 +1418,7 @@ Public Class QRBillGenerator
             System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(fileName))
             Me.GetQRBill(cropImage).Save(fileName)
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -1425,7 +1427,7 @@ Public Class QRBillGenerator
 
     ''' <summary>
     ''' If no content is given, the QR content is built from the current fields. Failures are
-    ''' swallowed like in SaveQRBill.
+    ''' passed on like in SaveQRBill.
     ''' </summary>
     Public Sub SaveQRCode(ByVal fileName As String, Optional ByVal qrCodeContent As String = "")
 
@@ -1436,6 +1438,7 @@ Public Class QRBillGenerator
             System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(fileName))
             Me.GetQRCode(qrCodeContent).Save(fileName)
         Catch ex As Exception
+            Throw
 
         End Try
 
