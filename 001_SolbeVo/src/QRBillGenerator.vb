@@ -228,6 +228,7 @@ Public Class QRBillGenerator
         Dim informationText As String = String.Empty
 
         Dim cropRectangle As New Rectangle
+        Dim uncroppedQrBill As Bitmap = Nothing
 
         Try
             ' "F" gives the member name, "Arial" or "Helvetica", which is then used as the family
@@ -694,7 +695,9 @@ Public Class QRBillGenerator
 
             ' GetQRCode returns 544 px at 300 dpi, so it is drawn about 46 × 46 mm at (67, 20.6)
             ' mm.
-            qrBillGraphic.DrawImage(Me.GetQRCode(GetQRCodeContent), paddingX, paddingY)
+            Using qrCodeImage As Bitmap = Me.GetQRCode(GetQRCodeContent)
+                qrBillGraphic.DrawImage(qrCodeImage, paddingX, paddingY)
+            End Using
 
             'Payment:Amount
             paddingY = 71.6
@@ -1161,7 +1164,11 @@ Public Class QRBillGenerator
                 End If
 
                 ' The returned bitmap is the cut-out copy, not the full slip.
+                uncroppedQrBill = qrBill
                 qrBill = qrBill.Clone(cropRectangle, Drawing.Imaging.PixelFormat.Undefined)
+                ' The full slip is released after the Graphics that draws on it.
+                qrBillGraphic.Dispose()
+                uncroppedQrBill.Dispose()
 
             End If
 
@@ -1234,6 +1241,10 @@ Public Class QRBillGenerator
             If Not CheckLicense() Then
                 qrBillGraphic.DrawString("Demo", fontSubHeaderText, New SolidBrush(Color.Red), New PointF(CSng(swissQRBillQRCodeBitmap.Width / 2), CSng(swissQRBillQRCodeBitmap.Height / 2)))
             End If
+            swissQRBillQRCodeImage.Dispose()
+            qrCode.Dispose()
+            qrBillGraphic.Dispose()
+            fontSubHeaderText.Dispose()
         Catch ex As Exception
             Throw
 
