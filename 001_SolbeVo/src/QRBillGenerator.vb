@@ -272,7 +272,6 @@ Public Class QRBillGenerator
             qrBillGraphic.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
             ' With smoothing off, the 1 px boundary lines are drawn without antialiasing.
             qrBillGraphic.SmoothingMode = Drawing2D.SmoothingMode.None
-            qrBillGraphic.InterpolationMode = Drawing2D.InterpolationMode.High
             qrBillGraphic.PixelOffsetMode = Drawing2D.PixelOffsetMode.None
 
             qrBillGraphic.Clear(Color.White)
@@ -587,7 +586,7 @@ Public Class QRBillGenerator
 
                 paddingY = paddingY + rectangle.Height
 
-                qrBillGraphic.DrawImage(My.Resources.Field_Debtor_Receipt, Convert.ToSingle(5.0), Convert.ToSingle(paddingY))
+                qrBillGraphic.DrawImage(My.Resources.Field_Debtor_Receipt, 5.0F, paddingY)
 
             End If
 
@@ -643,7 +642,7 @@ Public Class QRBillGenerator
                 paddingY = paddingY + fontFieldLabelHeight
             Else
                 ' The empty amount box is placed at 27 mm, beside the currency heading line.
-                qrBillGraphic.DrawImage(My.Resources.Field_Amount_Receipt, Convert.ToSingle(27.0), Convert.ToSingle(paddingY))
+                qrBillGraphic.DrawImage(My.Resources.Field_Amount_Receipt, 27.0F, paddingY)
 
                 paddingY = paddingY + rectangle.Height
 
@@ -738,7 +737,7 @@ Public Class QRBillGenerator
                                          New SolidBrush(Color.Black),
                                          New PointF(rectangle.X + rectangle.Width + 1, paddingY))
             Else
-                qrBillGraphic.DrawImage(My.Resources.Field_Amount_Payment, Convert.ToSingle(paddingX), Convert.ToSingle(paddingY))
+                qrBillGraphic.DrawImage(My.Resources.Field_Amount_Payment, paddingX, paddingY)
             End If
 
             'Payment Alternative Schemes
@@ -762,7 +761,7 @@ Public Class QRBillGenerator
                     ' The text before the first colon is drawn in bold, and the remaining parts
                     ' are joined without their colons. For example, "AB:x:y" shows a bold "AB"
                     ' followed by "xy". Text without a colon is drawn plain.
-                    informations = m_alternativeSchemes(iAlternativeScheme).Split(CType(":", Char))
+                    informations = m_alternativeSchemes(iAlternativeScheme).Split(":"c)
 
                     If informations.Length > 1 Then
                         informationImage = informations(0)
@@ -1111,7 +1110,7 @@ Public Class QRBillGenerator
 
                 paddingY = paddingY + rectangle.Height
 
-                qrBillGraphic.DrawImage(My.Resources.Field_Debtor_Payment, Convert.ToSingle(118.3), Convert.ToSingle(paddingY))
+                qrBillGraphic.DrawImage(My.Resources.Field_Debtor_Payment, 118.3F, paddingY)
 
             End If
 
@@ -1122,12 +1121,12 @@ Public Class QRBillGenerator
                 paddingX = 67.6
                 paddingY = 0.9
 
-                qrBillGraphic.DrawImage(My.Resources.Scissor_Top, Convert.ToSingle(paddingX), Convert.ToSingle(paddingY))
+                qrBillGraphic.DrawImage(My.Resources.Scissor_Top, paddingX, paddingY)
 
                 paddingX = 59.3
                 paddingY = 9.8
 
-                qrBillGraphic.DrawImage(My.Resources.Scissor_Middle, Convert.ToSingle(paddingX), Convert.ToSingle(paddingY))
+                qrBillGraphic.DrawImage(My.Resources.Scissor_Middle, paddingX, paddingY)
 
             End If
 
@@ -1193,7 +1192,6 @@ Public Class QRBillGenerator
 
         Dim fontSubHeaderText As Font = Nothing
         Dim qrBillGraphic As Graphics = Nothing
-        Dim qrCodeImage As Bitmap = Nothing
         Dim qrCodeGenerator As QRCodeGenerator = Nothing
         Dim qrCodeData As QRCodeData = Nothing
         Dim qrCode As QRCode = Nothing
@@ -1222,7 +1220,6 @@ Public Class QRBillGenerator
             qrBillGraphic.InterpolationMode = Drawing2D.InterpolationMode.High
             qrBillGraphic.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
             qrBillGraphic.SmoothingMode = Drawing2D.SmoothingMode.None
-            qrBillGraphic.InterpolationMode = Drawing2D.InterpolationMode.High
             qrBillGraphic.PixelOffsetMode = Drawing2D.PixelOffsetMode.None
 
             ' This cuts 80 px from each side, which is the 4-module quiet zone at 20 px per
