@@ -224,7 +224,7 @@ Public Class QRBillGenerator
         Dim stringFormat As StringFormat = Nothing
 
         Dim informations() As String = Nothing
-        Dim informationImage As String = String.Empty
+        Dim informationHeader As String = String.Empty
         Dim informationText As String = String.Empty
 
         Dim cropRectangle As New Rectangle
@@ -756,7 +756,7 @@ Public Class QRBillGenerator
             For iAlternativeScheme As Integer = 0 To 1
 
                 If Not String.IsNullOrEmpty(m_alternativeSchemes(iAlternativeScheme)) Then
-                    informationImage = String.Empty
+                    informationHeader = String.Empty
                     informationText = String.Empty
                     ' The text before the first colon is drawn in bold, and the remaining parts
                     ' are joined without their colons. For example, "AB:x:y" shows a bold "AB"
@@ -764,7 +764,7 @@ Public Class QRBillGenerator
                     informations = m_alternativeSchemes(iAlternativeScheme).Split(":"c)
 
                     If informations.Length > 1 Then
-                        informationImage = informations(0)
+                        informationHeader = informations(0)
                         For iInformation As Integer = 1 To informations.Length - 1
                             informationText = informationText & informations(iInformation)
                         Next
@@ -772,13 +772,13 @@ Public Class QRBillGenerator
                         informationText = informations(0)
                     End If
 
-                    If Not String.IsNullOrEmpty(informationImage) Then
+                    If Not String.IsNullOrEmpty(informationHeader) Then
                         rectangle = New RectangleF(paddingX,
                                                    paddingY,
-                                                   qrBillGraphic.MeasureString(informationImage, fontSubInformationHeaderText).Width,
-                                                   qrBillGraphic.MeasureString(informationImage, fontSubInformationHeaderText).Height)
+                                                   qrBillGraphic.MeasureString(informationHeader, fontSubInformationHeaderText).Width,
+                                                   qrBillGraphic.MeasureString(informationHeader, fontSubInformationHeaderText).Height)
 
-                        qrBillGraphic.DrawString(informationImage,
+                        qrBillGraphic.DrawString(informationHeader,
                                                  fontSubInformationHeaderText,
                                                  New SolidBrush(Color.Black),
                                                  rectangle)
@@ -1191,7 +1191,7 @@ Public Class QRBillGenerator
         Dim fontFamily As String = String.Empty
 
         Dim fontSubHeaderText As Font = Nothing
-        Dim qrBillGraphic As Graphics = Nothing
+        Dim qrCodeGraphic As Graphics = Nothing
         Dim qrCodeGenerator As QRCodeGenerator = Nothing
         Dim qrCodeData As QRCodeData = Nothing
         Dim qrCode As QRCode = Nothing
@@ -1215,16 +1215,16 @@ Public Class QRBillGenerator
             ' resolution mismatch.
             swissQRBillQRCodeImage.SetResolution(300, 300)
 
-            qrBillGraphic = Graphics.FromImage(swissQRBillQRCodeBitmap)
-            qrBillGraphic.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
-            qrBillGraphic.InterpolationMode = Drawing2D.InterpolationMode.High
-            qrBillGraphic.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
-            qrBillGraphic.SmoothingMode = Drawing2D.SmoothingMode.None
-            qrBillGraphic.PixelOffsetMode = Drawing2D.PixelOffsetMode.None
+            qrCodeGraphic = Graphics.FromImage(swissQRBillQRCodeBitmap)
+            qrCodeGraphic.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
+            qrCodeGraphic.InterpolationMode = Drawing2D.InterpolationMode.High
+            qrCodeGraphic.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
+            qrCodeGraphic.SmoothingMode = Drawing2D.SmoothingMode.None
+            qrCodeGraphic.PixelOffsetMode = Drawing2D.PixelOffsetMode.None
 
             ' This cuts 80 px from each side, which is the 4-module quiet zone at 20 px per
             ' module, and scales what remains to fill 544 px.
-            qrBillGraphic.DrawImage(swissQRBillQRCodeImage,
+            qrCodeGraphic.DrawImage(swissQRBillQRCodeImage,
                                     New Rectangle(0, 0, 544, 544),
                                     New Rectangle(80, 80, swissQRBillQRCodeImage.PhysicalDimension.Width - 160, swissQRBillQRCodeImage.PhysicalDimension.Height - 160),
                                     GraphicsUnit.Pixel)
@@ -1236,11 +1236,11 @@ Public Class QRBillGenerator
             ' "Demo" starts at the centre point, so the text sits right of and below the centre
             ' rather than centred.
             If Not CheckLicense() Then
-                qrBillGraphic.DrawString("Demo", fontSubHeaderText, New SolidBrush(Color.Red), New PointF(CSng(swissQRBillQRCodeBitmap.Width / 2), CSng(swissQRBillQRCodeBitmap.Height / 2)))
+                qrCodeGraphic.DrawString("Demo", fontSubHeaderText, New SolidBrush(Color.Red), New PointF(CSng(swissQRBillQRCodeBitmap.Width / 2), CSng(swissQRBillQRCodeBitmap.Height / 2)))
             End If
             swissQRBillQRCodeImage.Dispose()
             qrCode.Dispose()
-            qrBillGraphic.Dispose()
+            qrCodeGraphic.Dispose()
             fontSubHeaderText.Dispose()
         Catch ex As Exception
             Throw
